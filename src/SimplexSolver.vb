@@ -46,8 +46,7 @@ Public NotInheritable Class SimplexSolver
 
             For j As Integer = 1 To nOriginal : varNames.Add("x" & j.ToString()) : Next
             Dim slack(m - 1) As Integer, art(m - 1) As Integer
-            Array.Fill(slack, -1)
-            Array.Fill(art, -1)
+            For i As Integer = 0 To m - 1 : slack(i) = -1 : art(i) = -1 : Next
 
             ' Column layout is the originals, then for each row in order: "<=" gets slack s, ">="
             ' gets surplus e and artificial a, "=" gets only a.
