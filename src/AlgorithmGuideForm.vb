@@ -306,13 +306,15 @@ Public Class AlgorithmGuideForm
             MyBase.OnPaint(e)
             Dim g As Graphics = e.Graphics
             g.SmoothingMode = SmoothingMode.AntiAlias
-            ' Fonts and pens are created and disposed on every paint, so none are held between
-            ' repaints.
+            ' Fonts, pens and brushes are created and disposed on every paint, so none are held
+            ' between repaints.
             Using titleFont As New Font("Segoe UI", 17, FontStyle.Bold)
                 Using nodeFont As New Font("Segoe UI", 10, FontStyle.Bold)
                     Using small As New Font("Segoe UI", 9)
                         Using arrowPen As New Pen(Color.FromArgb(49, 81, 111), 2)
-                            g.DrawString("FLOWCHART - SIMPLESSO A DUE FASI", titleFont, New SolidBrush(Color.FromArgb(19, 43, 70)), 220, 12)
+                            Using titleBrush As New SolidBrush(Color.FromArgb(19, 43, 70))
+                                g.DrawString("FLOWCHART - SIMPLESSO A DUE FASI", titleFont, titleBrush, 220, 12)
+                            End Using
 
                             Dim x As Integer = 425
                             DrawNode(g, "INIZIO", x, 75, 280, 48, True, nodeFont)
@@ -400,7 +402,9 @@ Public Class AlgorithmGuideForm
             ' line. For a line pointing straight down they land at about (x2 ∓ 4.6, y2 − 8.9).
             Dim p1 As New PointF(x2 - 10 * Math.Cos(angle - 0.48), y2 - 10 * Math.Sin(angle - 0.48))
             Dim p2 As New PointF(x2 - 10 * Math.Cos(angle + 0.48), y2 - 10 * Math.Sin(angle + 0.48))
-            g.FillPolygon(New SolidBrush(linePen.Color), {New PointF(x2, y2), p1, p2})
+            Using headBrush As New SolidBrush(linePen.Color)
+                g.FillPolygon(headBrush, {New PointF(x2, y2), p1, p2})
+            End Using
         End Sub
     End Class
 

@@ -225,7 +225,9 @@ Public Class MainForm
             gridConstraints.EndEdit()
             UpdateFunctionPreview()
             Dim nv As Integer = CInt(numVars.Value)
-            Dim nc As Integer = CInt(numConstraints.Value)
+            ' The rows shown in the grid are solved, even when the spin box changed without a
+            ' rebuild.
+            Dim nc As Integer = gridConstraints.Rows.Count
             Dim objective(nv - 1) As Double
             Dim a(nc - 1, nv - 1) As Double
             Dim rhs(nc - 1) As Double

@@ -16,11 +16,11 @@ Public NotInheritable Class SimplexSolver
 
     Public Function Solve(p As LinearProblem) As SolverResult
         Try
+            log.Clear()
             Validate(p)
             nOriginal = p.C.Length
             m = p.B.Length
             iterations = 0
-            log.Clear()
             varNames.Clear()
             artificial.Clear()
 
@@ -122,7 +122,7 @@ Public NotInheritable Class SimplexSolver
         For Each s In p.Signs
             If s <> "<=" AndAlso s <> ">=" AndAlso s <> "=" Then Throw New ArgumentException("Segno di vincolo non valido")
         Next
-        For Each v In p.C.Concat(p.B)
+        For Each v In p.C.Concat(p.B).Concat(p.A.Cast(Of Double)())
             If Double.IsNaN(v) OrElse Double.IsInfinity(v) Then Throw New ArgumentException("Coefficienti non finiti")
         Next
     End Sub

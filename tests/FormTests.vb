@@ -66,6 +66,11 @@ Public Class FormTests
 
             ButtonNamed(form, "Copia passaggi").PerformClick()
             Assert.Equal(log.Text, Clipboard.GetText())
+
+            ' Lowering the count without "Crea tabella" still solves the three rows shown.
+            All(Of NumericUpDown)(form)(1).Value = 2
+            ButtonNamed(form, "RISOLVI").PerformClick()
+            Assert.Equal("Esito: Ottimo | Z = 36", ResultLabel(form).Text)
         End Using
     End Sub
 
