@@ -72,7 +72,7 @@ Public Class AlgorithmGuideForm
     End Sub
 
     Private Shared Sub AddPage(tabs As TabControl, title As String, content As String, Optional monospace As Boolean = False)
-        Dim panel As New TabPage(title) With {.BackColor = Color.White}
+        Dim page As New TabPage(title) With {.BackColor = Color.White}
         Dim box As New TextBox() With {
             .Dock = DockStyle.Fill,
             .Multiline = True,
@@ -87,9 +87,9 @@ Public Class AlgorithmGuideForm
         ' horizontally.
         box.Font = If(monospace, New Font("Consolas", 10), New Font("Segoe UI", 11))
         box.Text = NormalizeLineEndings(content)
-        panel.Padding = New Padding(16)
-        panel.Controls.Add(box)
-        tabs.TabPages.Add(panel)
+        page.Padding = New Padding(16)
+        page.Controls.Add(box)
+        tabs.TabPages.Add(page)
     End Sub
 
     ''' <summary>
@@ -312,7 +312,7 @@ Public Class AlgorithmGuideForm
                 Using nodeFont As New Font("Segoe UI", 10, FontStyle.Bold)
                     Using small As New Font("Segoe UI", 9)
                         Using arrowPen As New Pen(Color.FromArgb(49, 81, 111), 2)
-                            Using titleBrush As New SolidBrush(Color.FromArgb(19, 43, 70))
+                            Using titleBrush As New SolidBrush(Navy)
                                 g.DrawString("FLOWCHART - SIMPLESSO A DUE FASI", titleFont, titleBrush, 220, 12)
                             End Using
 
@@ -338,8 +338,8 @@ Public Class AlgorithmGuideForm
                             Using loopPen As New Pen(Color.FromArgb(65, 120, 160), 2)
                                 g.DrawLine(loopPen, 605, 390, 675, 390)
                                 g.DrawLine(loopPen, 675, 390, 675, 970)
-                                g.DrawLine(loopPen, 675, 970, 425, 970)
-                                DrawArrow(g, 425, 970, 425, 1010, loopPen)
+                                g.DrawLine(loopPen, 675, 970, x, 970)
+                                DrawArrow(g, x, 970, x, 1010, loopPen)
                             End Using
                             g.DrawString("NO: salta la fase 1", small, Brushes.SteelBlue, 685, 399)
                             DrawNode(g, "FASE 2: ripristina obiettivo originale\ne aggiorna i costi ridotti", x, 1050, 390, 76, False, nodeFont)
@@ -372,7 +372,7 @@ Public Class AlgorithmGuideForm
             Dim box As New Rectangle(x - w \ 2, y - h \ 2, w, h)
             ' Precedence is failure, then terminal, then decision, then a plain step. A failure
             ' node keeps its red fill even when terminal is also True.
-            Dim fill As Color = If(failure, Color.FromArgb(135, 51, 55), If(terminal, Color.FromArgb(19, 43, 70), If(decision, Color.FromArgb(145, 107, 35), Color.FromArgb(36, 83, 125))))
+            Dim fill As Color = If(failure, Color.FromArgb(135, 51, 55), If(terminal, Navy, If(decision, Color.FromArgb(145, 107, 35), Color.FromArgb(36, 83, 125))))
             Using fillBrush As New SolidBrush(fill), borderPen As New Pen(Color.FromArgb(224, 185, 98), 2)
                 If decision Then
                     ' The diamond's vertices are the midpoints of the bounding box edges, so it
