@@ -137,7 +137,6 @@ Public Class MainForm
     Private Shared Sub ConfigureGrid(grid As DataGridView)
         grid.AllowUserToAddRows = False
         grid.AllowUserToDeleteRows = False
-        grid.RowHeadersVisible = True
         grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
         grid.Dock = DockStyle.Fill
         grid.RowHeadersVisible = False
@@ -163,9 +162,9 @@ Public Class MainForm
             gridObjective.Columns.Add("c" & i, "x" & (i + 1))
             gridConstraints.Columns.Add("a" & i, "x" & (i + 1))
         Next
-        Dim c As New DataGridViewComboBoxColumn With {.Name = "sign", .HeaderText = "Segno"}
-        c.Items.AddRange(New Object() {"<=", ">=", "="})
-        gridConstraints.Columns.Add(c)
+        Dim signColumn As New DataGridViewComboBoxColumn With {.Name = "sign", .HeaderText = "Segno"}
+        signColumn.Items.AddRange(New Object() {"<=", ">=", "="})
+        gridConstraints.Columns.Add(signColumn)
         gridConstraints.Columns.Add("rhs", "Termine noto")
 
         gridObjective.Rows.Add()
