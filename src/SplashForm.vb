@@ -28,7 +28,7 @@ Public Class SplashForm
             .Bounds = New Rectangle(20, 115, 650, 35)
         }
 
-        Dim designtext As New Label() With {
+        Dim designText As New Label() With {
             .Text = "Progettato e sviluppato da",
             .Font = New Font("Segoe UI", 11),
             .ForeColor = Color.White,
@@ -52,7 +52,7 @@ Public Class SplashForm
             .Bounds = New Rectangle(20, 310, 650, 25)
         }
 
-        Controls.AddRange(New Control() {title, subtitle, designtext, author, credits})
+        Controls.AddRange(New Control() {title, subtitle, designText, author, credits})
 
         ' Stopping the timer first means no further tick runs Close again. The timer is disposed
         ' with the form.
